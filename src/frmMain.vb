@@ -29,6 +29,7 @@ Public Class frmMain
 	Private mServerDomain As String
 	Private mDoorServerPort As Integer
 	Private mSettingFile As String
+	Private mBroadcastIP As String
 	Public Language As String
 
 	Public Shared SNDetailTable As Dictionary(Of String, SNDetail)
@@ -134,6 +135,7 @@ Public Class frmMain
 				End If
 			Next
 		End If
+		mBroadcastIP = xml.GetValue("BroadcastIP", "255.255.255.255")
 		Language = xml.GetValue("Language", "")
 		If String.IsNullOrWhiteSpace(Language) Then
 			Language = "Chinese.xml"
@@ -203,7 +205,7 @@ Public Class frmMain
 	End Sub
 
 	Private Function GetBroadcastCommandDetail(oDetail As DeviceDetail) As OnlineAccessCommandDetail
-		Dim oClientDetail As New UDPClientDetail("255.255.255.255", mUDPPort, mLocalIP, mLocalPort)
+		Dim oClientDetail As New UDPClientDetail(mBroadcastIP, mUDPPort, mLocalIP, mLocalPort)
 		Dim oCmdDTL As New OnlineAccessCommandDetail(oClientDetail, oDetail.SN, oDetail.Password)
 		oCmdDTL.Timeout = 1000
 		oCmdDTL.RestartCount = 5
@@ -461,7 +463,7 @@ Public Class frmMain
 		oServer.OpenForciblyConnect()
 
 		If mUnload Then Exit Function
-		Dim oNoFPDeviceConnectDetail As New UDPClientDetail("255.255.255.255", mUDPPort, mLocalIP, mLocalPort)
+		Dim oNoFPDeviceConnectDetail As New UDPClientDetail(mBroadcastIP, mUDPPort, mLocalIP, mLocalPort)
 
 		Dim oCmdDTL As New OnlineAccessCommandDetail(oNoFPDeviceConnectDetail, "0000000000000000", "FFFFFFFF")
 		oCmdDTL.Timeout = 2000
