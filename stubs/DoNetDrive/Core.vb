@@ -297,6 +297,7 @@ Namespace Core.Connector.UDP
                     Dim oResult As UdpReceiveResult = Await oClient.ReceiveAsync().ConfigureAwait(False)
                     mAllocator.Dispatch(Encoding.UTF8.GetString(oResult.Buffer))
                 Catch ex As Exception
+                    ' Close ends the loop; another socket error loses one datagram.
                 End Try
             Loop
         End Sub
@@ -391,6 +392,7 @@ Namespace Core.Connector.TCPClient
                     sLine = Await oReader.ReadLineAsync().ConfigureAwait(False)
                 Loop
             Catch ex As Exception
+                ' The connection was closed.
             End Try
         End Sub
 

@@ -70,21 +70,20 @@ Public Class DeviceTests
     ''' Starts the devices and the window, runs a search until every device is done, then the checks.
     ''' </summary>
     Private Sub AfterSearch(oChecks As Action)
-        OnUIThread(Sub()
-            mDevices.Start("127.0.0.1", 8101, 8000)
-            mMain = OpenMain("<ServerIP>127.0.0.1</ServerIP>")
-            Try
+        mDevices.Start("127.0.0.1", 8101, 8000)
+        Try
+            WithMain(Sub(oMain)
+                mMain = oMain
                 Assert.Equal("127.0.0.1", mMain.cmbIP.Text)
                 mMain.butBegin.PerformClick()
                 Dim sEnds As String() = {"设置完成", "设备不支持", "连接失败"}
                 Assert.True(WaitUntil(Function() mMain.butBegin.Enabled AndAlso mMain.lvwDoor.Items.Count = 5 AndAlso
                                           mMain.lvwDoor.Items.Cast(Of ListViewItem).All(Function(o) sEnds.Contains(o.SubItems(4).Text)), 60))
                 oChecks()
-            Finally
-                mMain.Close()
-                mDevices.Stop()
-            End Try
-        End Sub)
+            End Sub, "<ServerIP>127.0.0.1</ServerIP>")
+        Finally
+            mDevices.Stop()
+        End Try
     End Sub
 
     Private Function Status(sSN As String) As String

@@ -11,34 +11,24 @@ Imports Xunit
 Public Class MainFormTests
     <Fact>
     Public Sub StartShowsTheChineseWindowWithTheModelTableLoaded()
-        OnUIThread(Sub()
-            Dim oMain As frmMain = OpenMain()
-            Try
-                Assert.Equal("门禁设备云服务器参数设置工具 Ver1.0", oMain.Text)
-                Assert.Equal("开始", oMain.butBegin.Text)
-                Assert.Equal("版本", oMain.lvwDoor.Columns(1).Text)
-                Assert.Equal("127.0.0.1", oMain.cmbIP.Text)
-                Assert.True(frmMain.SNDetailTable("FAC10000").IsFace)
-                Assert.True(frmMain.SNDetailTable("DRB40000").IsDoor)
-            Finally
-                oMain.Close()
-            End Try
+        WithMain(Sub(oMain)
+            Assert.Equal("门禁设备云服务器参数设置工具 Ver1.0", oMain.Text)
+            Assert.Equal("开始", oMain.butBegin.Text)
+            Assert.Equal("版本", oMain.lvwDoor.Columns(1).Text)
+            Assert.Equal("127.0.0.1", oMain.cmbIP.Text)
+            Assert.True(frmMain.SNDetailTable("FAC10000").IsFace)
+            Assert.True(frmMain.SNDetailTable("DRB40000").IsDoor)
         End Sub)
     End Sub
 
     <Fact>
     Public Sub ChoosingEnglishRelabelsTheWindow()
-        OnUIThread(Sub()
-            Dim oMain As frmMain = OpenMain()
-            Try
-                oMain.Cmb_Language.SelectedItem = "English"
-                Assert.Equal("Access Control Cloud Server Setup Tool Ver1.0", oMain.Text)
-                Assert.Equal("Begin", oMain.butBegin.Text)
-                Assert.Equal("Cloud server", oMain.gbServer.Text)
-                Assert.Equal("Result", oMain.lvwDoor.Columns(4).Text)
-            Finally
-                oMain.Close()
-            End Try
+        WithMain(Sub(oMain)
+            oMain.Cmb_Language.SelectedItem = "English"
+            Assert.Equal("Access Control Cloud Server Setup Tool Ver1.0", oMain.Text)
+            Assert.Equal("Begin", oMain.butBegin.Text)
+            Assert.Equal("Cloud server", oMain.gbServer.Text)
+            Assert.Equal("Result", oMain.lvwDoor.Columns(4).Text)
         End Sub)
     End Sub
 
@@ -69,33 +59,28 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub BeginRefusesABadPortOrServerNameWithAMessage()
-        OnUIThread(Sub()
-            Dim oMain As frmMain = OpenMain("<ServerIP>127.0.0.1</ServerIP>")
+        WithMain(Sub(oMain)
             Dim nMessages As Integer = 0
-            Try
-                Using oDialogs As New Dialogs
-                    For i As Integer = 1 To 3
-                        oDialogs.Add("MessageBoxForm", Sub(f)
-                                                           nMessages += 1
-                                                           f.Close()
-                                                       End Sub)
-                    Next
-                    oMain.TxtPort.Text = "abc"
-                    oMain.butBegin.PerformClick()
-                    oMain.TxtPort.Text = "65531"
-                    oMain.butBegin.PerformClick()
-                    oMain.TxtPort.Text = "9000"
-                    oMain.txtAddr.Text = "no-such-host.invalid"
-                    oMain.butBegin.PerformClick()
-                    Assert.True(WaitUntil(AddressOf oDialogs.Done, 10))
-                End Using
-                Assert.Equal(3, nMessages)
-                Assert.Equal("", oMain.txtServerIP.Text)
-                Assert.True(oMain.butBegin.Enabled)
-            Finally
-                oMain.Close()
-            End Try
-        End Sub)
+            Using oDialogs As New Dialogs
+                For i As Integer = 1 To 3
+                    oDialogs.Add("MessageBoxForm", Sub(f)
+                                                       nMessages += 1
+                                                       f.Close()
+                                                   End Sub)
+                Next
+                oMain.TxtPort.Text = "abc"
+                oMain.butBegin.PerformClick()
+                oMain.TxtPort.Text = "65531"
+                oMain.butBegin.PerformClick()
+                oMain.TxtPort.Text = "9000"
+                oMain.txtAddr.Text = "no-such-host.invalid"
+                oMain.butBegin.PerformClick()
+                Assert.True(WaitUntil(AddressOf oDialogs.Done, 10))
+            End Using
+            Assert.Equal(3, nMessages)
+            Assert.Equal("", oMain.txtServerIP.Text)
+            Assert.True(oMain.butBegin.Enabled)
+        End Sub, "<ServerIP>127.0.0.1</ServerIP>")
     End Sub
 
     <Fact>

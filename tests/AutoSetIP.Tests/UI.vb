@@ -48,6 +48,18 @@ Friend Module UI
         If oError IsNot Nothing Then ExceptionDispatchInfo.Capture(oError).Throw()
     End Sub
 
+    ''' <summary>Opens frmMain on the UI thread, runs the checks on it, and closes it.</summary>
+    Public Sub WithMain(oChecks As Action(Of frmMain), Optional sValues As String = "")
+        OnUIThread(Sub()
+            Dim oMain As frmMain = OpenMain(sValues)
+            Try
+                oChecks(oMain)
+            Finally
+                oMain.Close()
+            End Try
+        End Sub)
+    End Sub
+
     ''' <summary>Opens frmMain with a setting.xml that points the broadcast and the local IP at this machine.</summary>
     Public Function OpenMain(Optional sValues As String = "", Optional bWait As Boolean = True) As frmMain
         Dim sHere As String = AppDomain.CurrentDomain.BaseDirectory
