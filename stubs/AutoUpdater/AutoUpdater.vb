@@ -15,14 +15,16 @@ Public Class AutoUpdater
     Public Shared Event ApplicationExitEvent()
 
     Public Shared Sub Start(sURL As String)
+        ' The running program: the entry assembly, or the caller where a host runs it without one.
+        Dim oRunning As Version = If(Reflection.Assembly.GetEntryAssembly(), Reflection.Assembly.GetCallingAssembly()).GetName().Version
         If Synchronous Then
-            Check(sURL)
+            Check(sURL, oRunning)
         Else
-            Task.Run(Sub() Check(sURL))
+            Task.Run(Sub() Check(sURL, oRunning))
         End If
     End Sub
 
-    Private Shared Sub Check(sURL As String)
+    Private Shared Sub Check(sURL As String, oRunning As Version)
         Dim oItem As XElement
         Try
             Using oClient As New WebClient
@@ -33,7 +35,7 @@ Public Class AutoUpdater
             Return
         End Try
         Dim oVersion As New Version(oItem.Element("version").Value)
-        If oVersion <= New Version(Application.ProductVersion) Then Return
+        If oVersion <= oRunning Then Return
         Dim sText As String = String.Format("Version {0} is available at {1}. Update now?", oVersion, oItem.Element("url").Value)
         If MessageBox.Show(sText, AppTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
             RaiseEvent ApplicationExitEvent()
