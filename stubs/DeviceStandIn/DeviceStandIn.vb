@@ -26,6 +26,7 @@ Public Class DeviceHost
     Public ReadOnly Devices As List(Of Device)
     Private mUDP As UdpClient
     Private mTCP As TcpListener
+    Private mStopped As Boolean
 
     Public Sub New(sListFile As String)
         Devices = JsonConvert.DeserializeObject(Of List(Of Device))(File.ReadAllText(sListFile))
@@ -40,6 +41,7 @@ Public Class DeviceHost
     End Sub
 
     Public Sub [Stop]()
+        mStopped = True
         mUDP.Close()
         mTCP.Stop()
     End Sub
@@ -53,8 +55,8 @@ Public Class DeviceHost
                     mUDP.Send(bData, bData.Length, oResult.RemoteEndPoint)
                 Next
             Loop
-        Catch ex As ObjectDisposedException
-            ' Stopped.
+        Catch ex As Exception When mStopped
+            ' Stopped: Mono ends a pending receive or accept with an ObjectDisposedException or a SocketException.
         End Try
     End Sub
 
@@ -63,7 +65,7 @@ Public Class DeviceHost
             Do
                 Serve(Await mTCP.AcceptTcpClientAsync().ConfigureAwait(False))
             Loop
-        Catch ex As ObjectDisposedException
+        Catch ex As Exception When mStopped
             ' Stopped.
         End Try
     End Sub

@@ -19,7 +19,7 @@ Public Class DeviceTests
             Assert.Equal({2, 1}, {oFace.WorkMode, oFace.Restarts})
             Assert.Equal({0, 0}, {oFP.WorkMode, oFP.Restarts})
             Assert.Equal("设置完成", Status(oFace.SN))
-            Assert.Equal("7.05", mMain.lvwDoor.Items(1).SubItems(1).Text)
+            Assert.Equal("7.05", Row(oFace.SN).SubItems(1).Text)
             Assert.Equal("设备不支持", Status("XYZ0000000000004"))
             Assert.Equal("连接失败", Status("DRB4000000000005"))
             Assert.Single(mDevices.Devices.Select(Function(o) o.NetCode).Distinct)
@@ -86,12 +86,17 @@ Public Class DeviceTests
         End Try
     End Sub
 
+    ''' <summary>Devices are listed in the order their answers arrive.</summary>
+    Private Function Row(sSN As String) As ListViewItem
+        Return mMain.lvwDoor.Items.Cast(Of ListViewItem).Single(Function(o) o.Text = sSN)
+    End Function
+
     Private Function Status(sSN As String) As String
-        Return mMain.lvwDoor.Items.Cast(Of ListViewItem).Single(Function(o) o.Text = sSN).SubItems(4).Text
+        Return Row(sSN).SubItems(4).Text
     End Function
 
     Private Sub DoubleClick(sSN As String)
-        mMain.lvwDoor.Items.Cast(Of ListViewItem).Single(Function(o) o.Text = sSN).Selected = True
+        Row(sSN).Selected = True
         GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(mMain.lvwDoor, {EventArgs.Empty})
     End Sub
 
