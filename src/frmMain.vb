@@ -165,7 +165,7 @@ Public Class frmMain
 			AutoUpdater.AppTitle = GetLanguage("Title")
 			AutoUpdater.ShowRemindLaterButton = False
 			AutoUpdater.ShowSkipButton = False
-			AutoUpdater.Start("http://download.vendor.example/ToolDownload/Update/AutoSetServerIP/update.xml")
+			AutoUpdater.Start("https://download.vendor.example/ToolDownload/Update/AutoSetServerIP/update.xml")
 		Catch ex As Exception
 
 		End Try

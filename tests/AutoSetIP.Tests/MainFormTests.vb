@@ -1,7 +1,9 @@
 Imports System.IO
 Imports System.Net
+Imports System.Net.Security
 Imports System.Net.Sockets
 Imports System.Reflection
+Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
 Imports System.Windows.Forms
 Imports AutoSetIP
@@ -88,9 +90,13 @@ Public Class MainFormTests
         OnUIThread(Sub()
             Dim oServer As New TcpListener(IPAddress.Loopback, 0)
             oServer.Start()
-            Task.Run(Sub() ServeUpdate(oServer, "<item><version>99.0</version><url>http://download.vendor.example/new.zip</url></item>"))
+            ' A self-signed certificate for the update server's host name, with its key.
+            Dim oCert As New X509Certificate2("download.vendor.example.pfx", "")
+            Task.Run(Sub() ServeUpdate(oServer, oCert, "<item><version>99.0</version><url>https://download.vendor.example/new.zip</url></item>"))
             Dim oProxy As IWebProxy = WebRequest.DefaultWebProxy
             WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", CType(oServer.LocalEndpoint, IPEndPoint).Port)
+            ' The test's certificate is trusted for its own host name alone.
+            ServicePointManager.ServerCertificateValidationCallback = Function(s, c, ch, e) e = SslPolicyErrors.RemoteCertificateChainErrors AndAlso c.GetCertHashString() = oCert.GetCertHashString()
             ' Every frmMain adds a handler to the updater's shared event; only this test's may answer.
             GetType(AutoUpdater).GetField("ApplicationExitEventEvent", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
             Try
@@ -101,20 +107,31 @@ Public Class MainFormTests
                     Assert.False(oMain.butBegin.Enabled)
                 End Using
             Finally
+                ServicePointManager.ServerCertificateValidationCallback = Nothing
                 WebRequest.DefaultWebProxy = oProxy
                 oServer.Stop()
             End Try
         End Sub)
     End Sub
 
-    Private Shared Sub ServeUpdate(oServer As TcpListener, sBody As String)
+    ''' <summary>Serves the update file as a web proxy does for an https address: a tunnel, then TLS.</summary>
+    Private Shared Sub ServeUpdate(oServer As TcpListener, oCert As X509Certificate2, sBody As String)
         Using oClient As TcpClient = oServer.AcceptTcpClient()
             Dim oStream As NetworkStream = oClient.GetStream
             Dim oReader As New StreamReader(oStream)
+            If Not oReader.ReadLine().StartsWith("CONNECT download.vendor.example:443 ") Then Return
             Do While oReader.ReadLine() <> ""
             Loop
-            Dim bData As Byte() = Encoding.UTF8.GetBytes("HTTP/1.0 200 OK" & vbCrLf & "Content-Length: " & sBody.Length & vbCrLf & vbCrLf & sBody)
+            Dim bData As Byte() = Encoding.UTF8.GetBytes("HTTP/1.0 200 OK" & vbCrLf & vbCrLf)
             oStream.Write(bData, 0, bData.Length)
+            Using oTls As New SslStream(oStream)
+                oTls.AuthenticateAsServer(oCert)
+                oReader = New StreamReader(oTls)
+                Do While oReader.ReadLine() <> ""
+                Loop
+                bData = Encoding.UTF8.GetBytes("HTTP/1.0 200 OK" & vbCrLf & "Content-Length: " & sBody.Length & vbCrLf & vbCrLf & sBody)
+                oTls.Write(bData, 0, bData.Length)
+            End Using
         End Using
     End Sub
 End Class
