@@ -95,7 +95,6 @@ Public Class frmMain
 		Dim oProductModelList = oRetData("ProductModel").ToObject(Of List(Of ServerDeviceModelDetail))()
 		Dim oProductModelDict = oProductModelList.ToDictionary(Function(x) x.ModelID)
 		For Each o In oProductTypeDict
-			Dim oDetail As New SNDetail
 			If SNDetailTable.ContainsKey(o.Key) Then Continue For
 			Dim nModelID As Integer = CInt(o.Value(6))
 			If Not oProductModelDict.ContainsKey(nModelID) Then Continue For
@@ -562,15 +561,13 @@ Public Class frmMain
 			If sDoorType.IsDoor Then
 				Dim oGetVerCMD As New Door8800.SystemParameter.Version.ReadVersion(cmdDTL)
 				Await oConn.RunCommandAsync(oGetVerCMD)
-				Dim dtl = oGetVerCMD.getResult()
-				Dim oVerRET As Door8800.SystemParameter.Version.ReadVersion_Result = TryCast(dtl, Door8800.SystemParameter.Version.ReadVersion_Result)
+				Dim oVerRET As Door8800.SystemParameter.Version.ReadVersion_Result = TryCast(oGetVerCMD.getResult(), Door8800.SystemParameter.Version.ReadVersion_Result)
 				oDetail.Ver = oVerRET.Version
 				UpdateVerItem(oDetail.Item, String.Format("{0:0.00}", oDetail.Ver))
 			Else
 				Dim oGetVerCMD As New Fingerprint.SystemParameter.Version.ReadVersion(cmdDTL)
 				Await oConn.RunCommandAsync(oGetVerCMD)
-				Dim dtl = oGetVerCMD.getResult()
-				Dim oVerRET As Fingerprint.SystemParameter.Version.ReadVersion_Result = TryCast(dtl, Fingerprint.SystemParameter.Version.ReadVersion_Result)
+				Dim oVerRET As Fingerprint.SystemParameter.Version.ReadVersion_Result = TryCast(oGetVerCMD.getResult(), Fingerprint.SystemParameter.Version.ReadVersion_Result)
 				oDetail.Ver = oVerRET.Version
 
 				UpdateVerItem(oDetail.Item, String.Format("{0:0.00}", oDetail.Ver))
